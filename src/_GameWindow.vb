@@ -56,6 +56,7 @@ Public Class _GameWindow
 		m_gFrontBuffer = Me.CreateGraphics
 
 		m_bmBackground = New Bitmap(m_iBoundsWidth, m_iBoundsHeight)
+		Graphics.FromImage(m_bmBackground).FillRectangle(m_brsBackground, 0, 0, m_iBoundsWidth, m_iBoundsHeight)
 	End Sub
 
 	Public Sub DrawOffscreenBuffer()
@@ -222,8 +223,8 @@ Public Class _GameWindow
 
 		rSect = Rectangle.Intersect(rBounds, rSprite)
 
-		' True when the sprite's rectangle does not overlap the window at all.
-		Return rSect.IsEmpty
+		' True when the sprite's rectangle overlaps the window.
+		Return Not rSect.IsEmpty
 	End Function
 
 	Private Sub CheckBoundaryCollisions(ByVal sprCheck As _Sprite)
