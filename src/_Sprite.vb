@@ -276,6 +276,9 @@ Public Class _Sprite
 		bImage = New Bitmap(sFileName)
 
 		Load(bImage, iFrameCount, iFrameWidth, iFrameHeight, iFramesPerRow)
+
+		'The frames are copies, so the file's bitmap is released
+		bImage.Dispose()
 	End Sub
 
 	Private Overloads Sub Load(ByVal b As Bitmap, ByVal iFrameCount As Integer, ByVal iFrameWidth As Integer, ByVal iFrameHeight As Integer, ByVal iFramesPerRow As Integer)
