@@ -13,7 +13,6 @@ Imports System.Windows.Forms
 Public Class _Sprite
 	'Sprite variables
 	Private Const NUM_FRAMES As Integer = 256
-	Private Const MAX_SPRITES As Integer = 1024
 	Private m_bIsActive As Boolean 'Defines whether the sprite is active
 	Private m_iDirAngle As Integer 'Angle at which sprite moves
 	Private m_iVelocity As Integer 'Number of pixels sprite moves
@@ -120,7 +119,7 @@ Public Class _Sprite
 			m_iDirAngle = Value
 			' Converts degrees to radians (pi/180). Screen y grows downward, so 90 moves down.
 			' Direction 45 with Velocity 10 gives about 7.07 for both speeds.
-			dAngle = CType(m_iDirAngle * 0.0174532925199433R, Double)
+			dAngle = m_iDirAngle * 0.0174532925199433R
 			m_XSpd = m_iVelocity*Math.Cos(dAngle)
 			m_YSpd = m_iVelocity*Math.Sin(dAngle)
 
@@ -138,7 +137,7 @@ Public Class _Sprite
 			' order.
 			m_iVelocity = Value
 
-			dAngle = CType(m_iDirAngle * 0.0174532925199433R, Double)
+			dAngle = m_iDirAngle * 0.0174532925199433R
 			m_XSpd = m_iVelocity*Math.Cos(dAngle)
 			m_YSpd = m_iVelocity*Math.Sin(dAngle)
 
@@ -159,7 +158,7 @@ Public Class _Sprite
 	''' Display skips pixels of exactly this colour. SpriteAdd calls this with the window's colour.
 	''' </summary>
 	Public Sub setDrawSetTransparentColor(ByVal red As Byte, ByVal green As Byte, ByVal blue As Byte)
-		Dim clr As Color = Color.FromArgb(CType(red, Integer), CType(green, Integer), CType(blue, Integer))
+		Dim clr As Color = Color.FromArgb(red, green, blue)
 		' Set the transparent color
 		imaTransparency.SetColorKey(clr, clr)
 	End Sub
@@ -270,10 +269,8 @@ Public Class _Sprite
 	End Property
 
 	Private Overloads Sub Load(ByVal sFileName As String, ByVal iFrameCount As Integer, ByVal iFrameWidth As Integer, ByVal iFrameHeight As Integer, ByVal iFramesPerRow As Integer)
-		Dim bImage As Bitmap = Nothing
-
 		'Open the .bmp file
-		bImage = New Bitmap(sFileName)
+		Dim bImage As New Bitmap(sFileName)
 
 		Load(bImage, iFrameCount, iFrameWidth, iFrameHeight, iFramesPerRow)
 
@@ -282,15 +279,11 @@ Public Class _Sprite
 	End Sub
 
 	Private Overloads Sub Load(ByVal b As Bitmap, ByVal iFrameCount As Integer, ByVal iFrameWidth As Integer, ByVal iFrameHeight As Integer, ByVal iFramesPerRow As Integer)
-		Dim bFile As Boolean
 		Dim i, x As Integer
 		Dim y As Integer
 		Dim r As Rectangle
 		Dim rSrc As Rectangle
 		Dim g As Graphics
-
-		'Using file mode
-		bFile = True
 
 		'Check for a valid frame size
 		If iFrameWidth < 1 Or iFrameHeight < 1 Then
@@ -303,26 +296,24 @@ Public Class _Sprite
 			m_iTotalFrames = m_iTotalFrames + 1
 		Next i
 
-		If bFile Then	'Process for reading from a file
-			'Loop through each row and column reading in frames
-			For i = 0 To iFrameCount - 1
-				'Move to the next row of frames
-				If i > 0 And i Mod iFramesPerRow = 0 Then
-					y += iFrameHeight
-					x = 0
-				End If
+		'Loop through each row and column reading in frames
+		For i = 0 To iFrameCount - 1
+			'Move to the next row of frames
+			If i > 0 And i Mod iFramesPerRow = 0 Then
+				y += iFrameHeight
+				x = 0
+			End If
 
-				g = Graphics.FromImage(m_bmFrames(i))
+			g = Graphics.FromImage(m_bmFrames(i))
 
-				r = New Rectangle(0, 0, iFrameWidth, iFrameHeight)
-				rSrc = New Rectangle(x, y, iFrameWidth, iFrameHeight)
+			r = New Rectangle(0, 0, iFrameWidth, iFrameHeight)
+			rSrc = New Rectangle(x, y, iFrameWidth, iFrameHeight)
 
-				g.DrawImage(b, r, rSrc, GraphicsUnit.Pixel)
+			g.DrawImage(b, r, rSrc, GraphicsUnit.Pixel)
 
-				x += iFrameWidth
-				g.Dispose()
-			Next i
-		End If
+			x += iFrameWidth
+			g.Dispose()
+		Next i
 
 		' Width and Height come from these arguments, not from the frame bitmaps. Collision and
 		' erase use them.
