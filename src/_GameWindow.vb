@@ -13,7 +13,7 @@ Public Class _GameWindow
 	Private m_bmBackground As Bitmap
 	Private m_gFrontBuffer As Graphics
 	Private m_gDoubleBuffer As Graphics
-	Private m_brsBackground As Object = New SolidBrush(Color.Black)
+	Private m_brsBackground As Brush = New SolidBrush(Color.Black)
 	Private m_btTransRed As Byte
 	Private m_btTransGreen As Byte
 	Private m_btTransBlue As Byte
@@ -111,13 +111,7 @@ Public Class _GameWindow
 	End Sub
 
 	Public Overloads Sub DrawBackgroundImage(ByVal sFilename As String, ByVal lX As Integer, ByVal lY As Integer)
-		Dim bImage As Bitmap
-
-		bImage = Nothing
-
-		bImage = New Bitmap(sFilename)
-
-		DrawBackgroundImage(bImage, lX, lY)
+		DrawBackgroundImage(New Bitmap(sFilename), lX, lY)
 	End Sub
 
 	'Draw the passed bitmap onto the whole background bitmap
@@ -174,7 +168,6 @@ Public Class _GameWindow
 			Sprite = CType(m_sprSprites.Item(i), _Sprite)
 			If Sprite.MarkedForDelete Then
 				m_sprSprites.RemoveAt(i)
-				Sprite = Nothing
 			End If
 		Next i
 	End Sub
@@ -194,7 +187,7 @@ Public Class _GameWindow
 
 			sprSprite = CType(enumSprites.Current, _Sprite)
 
-			If sprSprite Is sprSpriteCheck = False Then
+			If sprSprite IsNot sprSpriteCheck Then
 				If sprSprite.IsActive Then
 					r1 = New Rectangle(sprSprite.X, sprSprite.Y, sprSprite.Width, sprSprite.Height)
 					rSect = Rectangle.Intersect(r1, rCheck)
@@ -261,10 +254,10 @@ Public Class _GameWindow
 
 		' Every active sprite under the point raises its own event, in list order. If none match,
 		' one event with Nothing follows.
-		Do While enumSprites.MoveNext
+		Do While EnumSprites.MoveNext
 			Dim spr As _Sprite
 
-			spr = CType(enumSprites.Current, _Sprite)
+			spr = CType(EnumSprites.Current, _Sprite)
 			If spr.IsActive Then
 				If spr.IntersectsPoint(e.X, e.Y) Then
 					RaiseEvent SpriteCollisionMouse(spr, e.X, e.Y)

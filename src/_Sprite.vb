@@ -74,7 +74,7 @@ Public Class _Sprite
 			' A positive lifetime reactivates the sprite. Zero or a negative value leaves IsActive
 			' as it is.
 			If m_iLifeTimeCounter > 0 Then
-				Isactive = True
+				IsActive = True
 			End If
 		End Set
 	End Property
