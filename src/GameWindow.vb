@@ -79,20 +79,20 @@ Public Class GameWindow
 		RaiseEvent CollisionEdge(CollisionEdgeObject, Nothing)
 	End Sub
 
-	Private Sub GameWindow1_SpriteCollision(ByVal sprSprite1 As _Sprite, ByVal sprSprite2 As _Sprite, ByVal iX As Integer, ByVal iY As Integer) Handles gw.SpriteCollision
+	Private Sub gw_SpriteCollision(ByVal sprSprite1 As _Sprite, ByVal sprSprite2 As _Sprite, ByVal iX As Integer, ByVal iY As Integer) Handles gw.SpriteCollision
 		' The overlap centre from the inner event is not kept; X and Y stay unchanged.
 		Sprite1 = sprSprite1
 		Sprite2 = sprSprite2
 		RaiseEvent Collision(CollisionObject, Nothing)
 	End Sub
 
-	Private Sub GameWindow1_SpriteCollisionMouse(ByVal sprSprite As _Sprite, ByVal ix As Integer, ByVal iy As Integer) Handles gw.SpriteCollisionMouse
+	Private Sub gw_SpriteCollisionMouse(ByVal sprSprite As _Sprite, ByVal ix As Integer, ByVal iy As Integer) Handles gw.SpriteCollisionMouse
 		X = ix
 		Y = iy
 
 		' Raised once for each active sprite under the point. NoCollisionMouse comes once when
 		' there is none, and Sprite1 then keeps its previous value.
-		If sprSprite Is Nothing = False Then
+		If sprSprite IsNot Nothing Then
 			Sprite1 = sprSprite
 			RaiseEvent CollisionMouse(CollisionMouseObject, Nothing)
 		Else

@@ -4,7 +4,6 @@
 ''' </summary>
 Public Class Sprite
 	Private sp As _Sprite
-	Private nnn As Integer
 
 	''' <summary>
 	''' Leaves sp as Nothing. Every other member throws NullReferenceException until Value is
