@@ -56,7 +56,9 @@ Public Class _GameWindow
 		m_gFrontBuffer = Me.CreateGraphics
 
 		m_bmBackground = New Bitmap(m_iBoundsWidth, m_iBoundsHeight)
-		Graphics.FromImage(m_bmBackground).FillRectangle(m_brsBackground, 0, 0, m_iBoundsWidth, m_iBoundsHeight)
+		Using g As Graphics = Graphics.FromImage(m_bmBackground)
+			g.FillRectangle(m_brsBackground, 0, 0, m_iBoundsWidth, m_iBoundsHeight)
+		End Using
 	End Sub
 
 	Public Sub DrawOffscreenBuffer()
